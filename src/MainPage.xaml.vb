@@ -49,10 +49,9 @@ Partial Public Class MainPage
         ' 文字列設定
         DirectCast(ApplicationBar.Buttons(0), ApplicationBarIconButton).Text = _vm.ChooseTitle
         DirectCast(ApplicationBar.Buttons(1), ApplicationBarIconButton).Text = _vm.SaveTitle
-        DirectCast(ApplicationBar.MenuItems(0), ApplicationBarMenuItem).Text = _vm.AboutTitle
+        DirectCast(ApplicationBar.MenuItems(1), ApplicationBarMenuItem).Text = _vm.AboutTitle
 
-        ' Runs after the captions above, so MenuItems(0) ends up with the file-size toggle caption
-        ' rather than AboutTitle.
+        ' MenuItems(0) is the file-size toggle, whose caption follows its state.
         UpdateIsEnabledResizeFilesize()
 
     End Sub
