@@ -61,10 +61,11 @@ Public Module Phone
                 Dim picture = TryCast(DirectCast(element, Image).Source, BitmapSource)
                 Console.WriteLine(If(picture Is Nothing, "[image]", $"[image {picture.PixelWidth}x{picture.PixelHeight}]"))
             ElseIf TypeOf element Is ListPicker Then
-                Dim list = DirectCast(element, ListPicker)
+                Dim list = DirectCast(element, ListPicker), n = 0
                 Console.WriteLine("[list]")
-                For Each item In If(list.ItemsSource?.Cast(Of Object)(), {}).Select(Function(x, n) (x, n))
-                    Console.WriteLine($"{If(item.x Is list.SelectedItem, "*", " ")} {item.n + 1}. {item.x}")
+                For Each item In If(list.ItemsSource, New Object() {})
+                    n += 1
+                    Console.WriteLine($"{If(item Is list.SelectedItem, "*", " ")} {n}. {item}")
                 Next
             ElseIf TypeOf element Is Slider Then
                 Console.WriteLine($"[slider {DirectCast(element, Slider).Value}]")

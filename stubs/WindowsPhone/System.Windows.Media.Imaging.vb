@@ -51,8 +51,6 @@ Namespace System.Windows.Media.Imaging
 
     Public Enum BitmapCreateOptions
         None = 0
-        DelayCreation = 2
-        IgnoreImageCache = 8
         BackgroundCreation = 16
     End Enum
 

@@ -25,7 +25,6 @@ Namespace System.Windows.Navigation
 
         Public ReadOnly Property Uri As Uri
         Public ReadOnly Property Exception As Exception
-        Public Property Handled As Boolean
     End Class
 
     Public NotInheritable Class NavigationService

@@ -57,13 +57,10 @@ Namespace System.Windows
 
     Public Enum MessageBoxButton
         OK
-        OKCancel
     End Enum
 
     Public Enum MessageBoxResult
-        None = 0
         OK = 1
-        Cancel = 2
     End Enum
 
     Public Enum Visibility
@@ -160,7 +157,6 @@ Namespace System.Windows
 
         Friend Shared Function ConvertTo(value As Object, type As Type) As Object
             If value Is Nothing OrElse type.IsInstanceOfType(value) Then Return value
-            If type.IsEnum Then Return [Enum].Parse(type, value.ToString())
             Return Convert.ChangeType(value, type, Globalization.CultureInfo.InvariantCulture)
         End Function
     End Class
