@@ -51,8 +51,9 @@ Public Module Phone
 
     ' The page's visible elements in order, then the application bar.
     Private Sub Print(app As QuickResize.App)
-        If app.RootVisual Is Nothing Then Return
-        Dim page = DirectCast(app.RootFrame.Content, PhoneApplicationPage)
+        Dim frame = TryCast(app.RootVisual, PhoneApplicationFrame)
+        If frame Is Nothing Then Return
+        Dim page = DirectCast(frame.Content, PhoneApplicationPage)
         Console.WriteLine("----")
         For Each element In Shown(page)
             If TypeOf element Is TextBlock Then
