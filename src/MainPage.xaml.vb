@@ -40,7 +40,7 @@ Partial Public Class MainPage
         ' リサイズ選択を選択済み indexデータソースに双方向バインド
         Dim sourceBind = New Binding("SelectedPercentage")
         sourceBind.Mode = BindingMode.TwoWay
-        sourceBind.Source = _vm.SelectedPercentage
+        sourceBind.Source = _vm
         ctlResizePercent.SetBinding(ListPicker.SelectedItemProperty, sourceBind)
 
         ' ディスパッチャ

@@ -55,7 +55,7 @@ Public Class QuickResizeViewModel
         ' the stream must be seekable.
         SyncLock _syncRoot
             'デフォルトファイル上書き確認メッセージは行わせないため、先にファイルを消す
-            _isoStore.DeleteFile(FileName)
+            If HasFile() Then _isoStore.DeleteFile(FileName)
 
             'ストリームの先頭から再開
             s.Position = 0
@@ -99,7 +99,7 @@ Public Class QuickResizeViewModel
     ''' </summary>
     Public Sub New()
         'オリジナルデータとして保存されているファイルを消す
-        _isoStore.DeleteFile(FileName)
+        If HasFile() Then _isoStore.DeleteFile(FileName)
 
         '各設定を復元する
         LoadSetting()
@@ -237,6 +237,8 @@ Public Class QuickResizeViewModel
         OriginalHeight = info.Height
         OriginalWidth = info.Width
 
+        'ExifLibが読み進めたので、シークを先頭に戻す
+        s.Seek(0, SeekOrigin.Begin)
         Dim villa = New BitmapImage
         villa.SetSource(s)
 
@@ -324,6 +326,8 @@ Public Class QuickResizeViewModel
                 CType((OriginalPicture.PixelHeight * SelectedPercentage.Percentage), Integer), _
                 0, Quality)
 
+            '書き出しでシークが最後にあるので、先頭に戻す
+            stream.Seek(0, SeekOrigin.Begin)
             Dim villa = New BitmapImage
             villa.SetSource(stream)
             villa.CreateOptions = BitmapCreateOptions.BackgroundCreation

@@ -29,9 +29,8 @@ Namespace System.Windows.Media.Imaging
             End Get
         End Property
 
-        ' Decodes the whole JPEG from the start of the stream and leaves the stream at its end.
+        ' Decodes the JPEG from the stream's position on and leaves the stream at its end.
         Friend Shared Function Decode(source As Stream) As SKBitmap
-            source.Position = 0
             Using copy As New MemoryStream()
                 source.CopyTo(copy)
                 Return SKBitmap.Decode(copy.ToArray())

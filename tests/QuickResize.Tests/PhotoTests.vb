@@ -30,6 +30,7 @@ Public Class PhotoTests
         Assert.Equal(30, vm.Quality)
         Using expected As New MemoryStream()
             vm.OriginalPicture.SaveJpeg(expected, 400, 300, 0, 30)
+            expected.Position = 0
             Assert.Equal(BitmapSource.Decode(expected).Bytes, vm.ResizedPicture.Bitmap.Bytes)
         End Using
     End Sub
