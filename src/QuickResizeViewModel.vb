@@ -239,15 +239,15 @@ Public Class QuickResizeViewModel
 
         'ExifLibが読み進めたので、シークを先頭に戻す
         s.Seek(0, SeekOrigin.Begin)
-        Dim villa = New BitmapImage
-        villa.SetSource(s)
+        Dim bitmapImage = New BitmapImage
+        bitmapImage.SetSource(s)
 
-        villa.CreateOptions = BitmapCreateOptions.BackgroundCreation
+        bitmapImage.CreateOptions = BitmapCreateOptions.BackgroundCreation
         ' The OriginalPicture setter calls ChangeResizedPicture, which does nothing on the first
         ' photo because ResizedPicture is still Nothing; setting ResizedPicture next lets later
         ' re-renders run.
-        OriginalPicture = New WriteableBitmap(villa)
-        ResizedPicture = New WriteableBitmap(villa)
+        OriginalPicture = New WriteableBitmap(bitmapImage)
+        ResizedPicture = New WriteableBitmap(bitmapImage)
 
         'サイズリスト作成
         SetResizePercentList(OriginalWidth, OriginalHeight)
@@ -328,10 +328,10 @@ Public Class QuickResizeViewModel
 
             '書き出しでシークが最後にあるので、先頭に戻す
             stream.Seek(0, SeekOrigin.Begin)
-            Dim villa = New BitmapImage
-            villa.SetSource(stream)
-            villa.CreateOptions = BitmapCreateOptions.BackgroundCreation
-            ResizedPicture = New WriteableBitmap(villa)
+            Dim bitmapImage = New BitmapImage
+            bitmapImage.SetSource(stream)
+            bitmapImage.CreateOptions = BitmapCreateOptions.BackgroundCreation
+            ResizedPicture = New WriteableBitmap(bitmapImage)
 
         End Using
         '品質を更新した場合ファイルサイズも変わっているはずだ
