@@ -185,15 +185,15 @@ Public Class QuickResizeViewModel
         ' LoadSetting falls back to the first entry, so 100% is the default. The factors are exact
         ' binary fractions, so a saved Percentage compares equal when read back. For 4000x3000 the
         ' sizes are 3000x2250, 2000x1500, 1000x750 and 500x375.
-        Dim _pList = New ObservableCollection(Of ResizePercentage)()
+        Dim percentageList = New ObservableCollection(Of ResizePercentage)()
 
-        _pList.Add(New ResizePercentage(width, height, 1)) '100%
-        _pList.Add(New ResizePercentage(width, height, 0.75)) '4:3
-        _pList.Add(New ResizePercentage(width, height, 0.5)) '2:1
-        _pList.Add(New ResizePercentage(width, height, 0.25)) '4:1
-        _pList.Add(New ResizePercentage(width, height, 0.125)) '8:1
+        percentageList.Add(New ResizePercentage(width, height, 1)) '100%
+        percentageList.Add(New ResizePercentage(width, height, 0.75)) '4:3
+        percentageList.Add(New ResizePercentage(width, height, 0.5)) '2:1
+        percentageList.Add(New ResizePercentage(width, height, 0.25)) '4:1
+        percentageList.Add(New ResizePercentage(width, height, 0.125)) '8:1
 
-        PercentageSource = _pList
+        PercentageSource = percentageList
     End Sub
 
     Public Property OriginalWidth() As Integer
