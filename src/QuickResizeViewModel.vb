@@ -304,7 +304,7 @@ Public Class QuickResizeViewModel
         Set(ByVal value As Boolean)
             _isEnabledResizeFileSize = value
             RaisePropertyChanged("IsEnabledResizeFileSize")
-            CalcuateResizedFileSize()
+            CalculateResizedFileSize()
             SaveSetting()
         End Set
     End Property
@@ -335,10 +335,10 @@ Public Class QuickResizeViewModel
 
         End Using
         '品質を更新した場合ファイルサイズも変わっているはずだ
-        CalcuateResizedFileSize()
+        CalculateResizedFileSize()
     End Sub
 
-    Private Sub CalcuateResizedFileSize()
+    Private Sub CalculateResizedFileSize()
         If Not Me.IsEnabledResizeFileSize Then Return
         If Me.SelectedPercentage Is Nothing Then Return
         '非同期で算出するので、一旦計算中の表示を行う
